@@ -1,0 +1,55 @@
+/* Preloaded (LD_PRELOAD) stand-in that makes a pseudo-terminal behave as the Windows COM port the
+   programs were written for. It touches only character devices of the pty slave majors 136..143:
+   - the modem-control ioctls TIOCMGET, TIOCMSET, TIOCMBIS and TIOCMBIC succeed (TIOCMGET: no lines set);
+   - a poll of that one descriptor for input with an infinite timeout returns at once as readable while
+     FIONREAD says nothing is queued, so that a read of 0 bytes returns 0 as on Windows. */
+#define _GNU_SOURCE
+#include <dlfcn.h>
+#include <poll.h>
+#include <stdarg.h>
+#include <sys/ioctl.h>
+#include <sys/stat.h>
+#include <sys/sysmacros.h>
+
+static int real_ioctl(int fd, unsigned long request, void *arg)
+{
+    static int (*next)(int, unsigned long, ...);
+    if (!next)
+        next = (int (*)(int, unsigned long, ...))dlsym(RTLD_NEXT, "ioctl");
+    return next(fd, request, arg);
+}
+
+static int is_pty(int fd)
+{
+    struct stat st;
+    return fstat(fd, &st) == 0 && S_ISCHR(st.st_mode) && major(st.st_rdev) >= 136 && major(st.st_rdev) <= 143;
+}
+
+int ioctl(int fd, unsigned long request, ...)
+{
+    va_list ap;
+    void *arg;
+    va_start(ap, request);
+    arg = va_arg(ap, void *);
+    va_end(ap);
+    if ((request == TIOCMGET || request == TIOCMSET || request == TIOCMBIS || request == TIOCMBIC) && is_pty(fd)) {
+        if (request == TIOCMGET)
+            *(int *)arg = 0;
+        return 0;
+    }
+    return real_ioctl(fd, request, arg);
+}
+
+int poll(struct pollfd *fds, nfds_t nfds, int timeout)
+{
+    static int (*next)(struct pollfd *, nfds_t, int);
+    int queued;
+    if (!next)
+        next = (int (*)(struct pollfd *, nfds_t, int))dlsym(RTLD_NEXT, "poll");
+    if (nfds == 1 && timeout < 0 && (fds[0].events & POLLIN) && is_pty(fds[0].fd)
+        && real_ioctl(fds[0].fd, FIONREAD, &queued) == 0 && queued == 0) {
+        fds[0].revents = POLLIN;
+        return 1;
+    }
+    return next(fds, nfds, timeout);
+}
