@@ -59,7 +59,7 @@ Public Class frmMain
                                             ComboBox5, ComboBox6, ComboBox7, ComboBox8, _
                                             ComboBox9, ComboBox10}
         For i = 0 To cmbboxOUTs.Length - 1
-            AddHandler cmbboxOUTs(i).TextChanged, AddressOf cmbboxOUTs_TextChanged
+            AddHandler cmbboxOUTs(i).SelectedIndexChanged, AddressOf cmbboxOUTs_TextChanged
             AddHandler cmbboxOUTs(i).DropDown, AddressOf cmbboxOUTs_DropDown
             AddHandler cmbboxOUTs(i).DropDownClosed, AddressOf cmbboxOUTs_DropDownClosed
         Next
@@ -251,7 +251,7 @@ Public Class frmMain
                         lblConnect.BackColor = System.Drawing.Color.LawnGreen
                         lblConnect.Text = "COMM ON"
                         cmbPortName.Enabled = False
-                        ' OpenF is set only after the combo boxes are filled, so the TextChanged
+                        ' OpenF is set only after the combo boxes are filled, so the SelectedIndexChanged
                         ' events raised above send no "F" command back.
                         OpenF = True
                         ErrMess = ""

@@ -74,7 +74,7 @@ Public Class frmMain
 
         ' Combobox 10個に Eventを設定
         For I = 0 To cmbboxOUTs.Length - 1
-            AddHandler cmbboxOUTs(I).TextChanged, AddressOf cmbboxOUTs_TextChanged
+            AddHandler cmbboxOUTs(I).SelectedIndexChanged, AddressOf cmbboxOUTs_TextChanged
             AddHandler cmbboxOUTs(I).DropDown, AddressOf cmbboxOUTs_DropDown
             AddHandler cmbboxOUTs(I).DropDownClosed, AddressOf cmbboxOUTs_DropDownClosed
         Next I
