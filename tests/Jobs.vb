@@ -141,12 +141,13 @@ Public MustInherit Class Jobs
 
     <Fact>
     Public Sub ChoosingAnOutput()
-        Dim dev As Device = Open(New Device())
+        Dim dev As Device = Open(New Device("1000:3000"))
         Connect(dev)
         Click("btnManu")
         Outputs()(0).SelectedIndex = 9
         Pump(300)
         Assert.Equal({"A", "A", "G", "F000A000A000F00140019001E00230028002D0032", "G"}, dev.Commands())
+        Assert.Equal(Color.Coral, Outputs()(0).BackColor)
     End Sub
 
     <Fact>
@@ -231,12 +232,16 @@ Public MustInherit Class Jobs
         Form.Dispose()
         Form = Nothing
         Using p As Process = Process.Start(New ProcessStartInfo("mono", exe) With {.UseShellExecute = False})
-            Dim xdo As Func(Of String, String) = Function(args) Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd().Trim()
-            Dim w As String = xdo("search --sync --name ""^Setter for Audio FRQ Sensor$""")
-            Threading.Thread.Sleep(1000)
-            xdo("mousemove --window " & w & " " & x & " " & y & " click 1")
-            Assert.True(p.WaitForExit(10000))
-            Assert.Equal(0, p.ExitCode)
+            Try
+                Dim xdo As Func(Of String, String) = Function(args) Process.Start(New ProcessStartInfo("timeout", "20 xdotool " & args) With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd().Trim()
+                Dim w As String = xdo("search --sync --name ""^Setter for Audio FRQ Sensor$""")
+                Threading.Thread.Sleep(1000)
+                xdo("mousemove --window " & w & " " & x & " " & y & " click 1")
+                Assert.True(p.WaitForExit(10000))
+                Assert.Equal(0, p.ExitCode)
+            Finally
+                If Not p.HasExited Then p.Kill()
+            End Try
         End Using
     End Sub
 End Class
