@@ -62,6 +62,7 @@ Public Class Device
     Public Sub Dispose() Implements IDisposable.Dispose
         Process.Start("kill", CStr(Socat.Id)).WaitForExit()
         Socat.WaitForExit()
+        Directory.Delete(Folder, True)
     End Sub
 End Class
 
