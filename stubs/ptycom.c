@@ -2,7 +2,8 @@
    programs were written for. It touches only character devices of the pty slave majors 136..143:
    - the modem-control ioctls TIOCMGET, TIOCMSET, TIOCMBIS and TIOCMBIC succeed (TIOCMGET: no lines set);
    - a poll of that one descriptor for input with an infinite timeout returns at once as readable while
-     FIONREAD says nothing is queued, so that a read of 0 bytes returns 0 as on Windows. */
+     FIONREAD says nothing is queued, so that a read of 0 bytes returns 0 as on Windows;
+   - a read of a real count still waits for its bytes (the port is opened O_NONBLOCK). */
 #define _GNU_SOURCE
 #include <dlfcn.h>
 #include <poll.h>
@@ -10,6 +11,7 @@
 #include <sys/ioctl.h>
 #include <sys/stat.h>
 #include <sys/sysmacros.h>
+#include <unistd.h>
 
 static int real_ioctl(int fd, unsigned long request, void *arg)
 {
@@ -40,16 +42,36 @@ int ioctl(int fd, unsigned long request, ...)
     return real_ioctl(fd, request, arg);
 }
 
-int poll(struct pollfd *fds, nfds_t nfds, int timeout)
+static int real_poll(struct pollfd *fds, nfds_t nfds, int timeout)
 {
     static int (*next)(struct pollfd *, nfds_t, int);
-    int queued;
     if (!next)
         next = (int (*)(struct pollfd *, nfds_t, int))dlsym(RTLD_NEXT, "poll");
-    if (nfds == 1 && timeout < 0 && (fds[0].events & POLLIN) && is_pty(fds[0].fd)
-        && real_ioctl(fds[0].fd, FIONREAD, &queued) == 0 && queued == 0) {
+    return next(fds, nfds, timeout);
+}
+
+static int nothing_queued(int fd)
+{
+    int queued;
+    return is_pty(fd) && real_ioctl(fd, FIONREAD, &queued) == 0 && queued == 0;
+}
+
+int poll(struct pollfd *fds, nfds_t nfds, int timeout)
+{
+    if (nfds == 1 && timeout < 0 && (fds[0].events & POLLIN) && nothing_queued(fds[0].fd)) {
         fds[0].revents = POLLIN;
         return 1;
     }
-    return next(fds, nfds, timeout);
+    return real_poll(fds, nfds, timeout);
+}
+
+ssize_t read(int fd, void *buf, size_t count)
+{
+    static ssize_t (*next)(int, void *, size_t);
+    struct pollfd wait = { fd, POLLIN, 0 };
+    if (!next)
+        next = (ssize_t (*)(int, void *, size_t))dlsym(RTLD_NEXT, "read");
+    if (count > 0 && nothing_queued(fd))
+        real_poll(&wait, 1, -1);
+    return next(fd, buf, count);
 }
