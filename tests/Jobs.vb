@@ -157,15 +157,18 @@ Public MustInherit Class Jobs
         Click("btnManu")
         Using boxes As New Boxes()
             Click("btnWrite")
-            Assert.Equal("Command done", boxes.Shown.Last().Split(":"c)(0))
+            Assert.Equal("Command done: デバイスの不揮発メモリに Threshold値と" & vbCr & "出力端子に対応する周波数を書込みました。", boxes.Shown.Last())
         End Using
         Assert.Contains("P", dev.Commands())
         Assert.Equal("1000 5 10 15 20 25 30 35 40 45 50", File.ReadAllText(dev.Memory).Trim())
     End Sub
 
+    ' Cancel; a stand-in whose memory (a folder) cannot be written; a peer that answers A alone.
     <Fact>
     Public Sub WriteErrors()
-        Dim broken As Device = Open(New Device(), New Device(New Dictionary(Of Char, Byte()) From {{"A"c, Text2Bytes("Z")}}))
+        Dim connected(23) As Byte
+        connected(0) = AscW("Z"c)
+        Dim broken As Device = Open(New Device(), New Device(New Dictionary(Of Char, Byte()) From {{"A"c, connected}}))
         Directory.CreateDirectory(broken.Memory)
         Connect(broken)
         Click("btnManu")
@@ -184,13 +187,6 @@ Public MustInherit Class Jobs
         End Using
         Assert.Equal(1, broken.Count("P"))
     End Sub
-
-    ' The 24-byte reply to A: 'Z' then zeros.
-    Private Shared Function Text2Bytes(ByVal first As String) As Byte()
-        Dim b(23) As Byte
-        b(0) = AscW(first)
-        Return b
-    End Function
 
     <Fact>
     Public Sub ThresholdModeChange()
