@@ -1,16 +1,15 @@
-/* Preloaded (LD_PRELOAD) stand-in that makes a pseudo-terminal behave as the Windows COM port the
-   programs were written for. It touches only character devices of the pty slave majors 136..143:
+/* Preloaded (LD_PRELOAD) stand-in that makes a terminal device (a pseudo-terminal, ttyS*, ttyUSB*, ttyACM*)
+   behave as the Windows COM port the programs were written for. It touches only terminal devices:
    - the modem-control ioctls TIOCMGET, TIOCMSET, TIOCMBIS and TIOCMBIC succeed (TIOCMGET: no lines set);
    - a poll of that one descriptor for input with an infinite timeout returns at once as readable while
      FIONREAD says nothing is queued, so that a read of 0 bytes returns 0 as on Windows;
    - a read of a real count still waits for its bytes (the port is opened O_NONBLOCK). */
 #define _GNU_SOURCE
 #include <dlfcn.h>
+#include <errno.h>
 #include <poll.h>
 #include <stdarg.h>
 #include <sys/ioctl.h>
-#include <sys/stat.h>
-#include <sys/sysmacros.h>
 #include <unistd.h>
 
 static int real_ioctl(int fd, unsigned long request, void *arg)
@@ -21,10 +20,11 @@ static int real_ioctl(int fd, unsigned long request, void *arg)
     return next(fd, request, arg);
 }
 
-static int is_pty(int fd)
+static int is_tty(int fd)
 {
-    struct stat st;
-    return fstat(fd, &st) == 0 && S_ISCHR(st.st_mode) && major(st.st_rdev) >= 136 && major(st.st_rdev) <= 143;
+    int saved = errno, tty = isatty(fd);
+    errno = saved;
+    return tty;
 }
 
 int ioctl(int fd, unsigned long request, ...)
@@ -34,7 +34,7 @@ int ioctl(int fd, unsigned long request, ...)
     va_start(ap, request);
     arg = va_arg(ap, void *);
     va_end(ap);
-    if ((request == TIOCMGET || request == TIOCMSET || request == TIOCMBIS || request == TIOCMBIC) && is_pty(fd)) {
+    if ((request == TIOCMGET || request == TIOCMSET || request == TIOCMBIS || request == TIOCMBIC) && is_tty(fd)) {
         if (request == TIOCMGET)
             *(int *)arg = 0;
         return 0;
@@ -53,7 +53,7 @@ static int real_poll(struct pollfd *fds, nfds_t nfds, int timeout)
 static int nothing_queued(int fd)
 {
     int queued;
-    return is_pty(fd) && real_ioctl(fd, FIONREAD, &queued) == 0 && queued == 0;
+    return is_tty(fd) && real_ioctl(fd, FIONREAD, &queued) == 0 && queued == 0;
 }
 
 int poll(struct pollfd *fds, nfds_t nfds, int timeout)

@@ -84,6 +84,13 @@ Public MustInherit Class Jobs
             Connect(Devices(1))
             Assert.False(PortOf(Form).IsOpen)
             Assert.Equal({"Communication Error: 接続機器から応答がありません", "Communication Error: 応答データが違っています" & vbCrLf & "接続に異常があります" & vbCrLf & "もう一度実行してみて下さい。"}, boxes.Shown)
+            ' A serial port that is no pty, with nothing on it (where the machine has one).
+            If File.Exists("/dev/ttyS0") Then
+                Find(Of ComboBox)(Form, "cmbPortName").SelectedItem = "/dev/ttyS0"
+                Click("btnConnect")
+                Assert.False(PortOf(Form).IsOpen)
+                Assert.Equal(boxes.Shown(0), boxes.Shown.Last())
+            End If
         End Using
         Assert.Equal("COMM OFF", Text("lblConnect"))
     End Sub
