@@ -26,7 +26,11 @@ Public MustInherit Class Jobs
     End Function
 
     Protected Sub Connect(ByVal dev As Device)
-        Find(Of ComboBox)(Form, "cmbPortName").SelectedItem = dev.Port
+        Connect(dev.Port)
+    End Sub
+
+    Protected Sub Connect(ByVal port As String)
+        Find(Of ComboBox)(Form, "cmbPortName").SelectedItem = port
         Click("btnConnect")
     End Sub
 
@@ -86,8 +90,7 @@ Public MustInherit Class Jobs
             Assert.Equal({"Communication Error: 接続機器から応答がありません", "Communication Error: 応答データが違っています" & vbCrLf & "接続に異常があります" & vbCrLf & "もう一度実行してみて下さい。"}, boxes.Shown)
             ' A serial port that is no pty, with nothing on it (where the machine has one).
             If File.Exists("/dev/ttyS0") Then
-                Find(Of ComboBox)(Form, "cmbPortName").SelectedItem = "/dev/ttyS0"
-                Click("btnConnect")
+                Connect("/dev/ttyS0")
                 Assert.False(PortOf(Form).IsOpen)
                 Assert.Equal(boxes.Shown(0), boxes.Shown.Last())
             End If
