@@ -95,6 +95,9 @@ Public MustInherit Class Jobs
                 Assert.Equal(boxes.Shown(0), boxes.Shown.Last())
             End If
         End Using
+        ' A machine with no serial ports: the list is empty and nothing is chosen.
+        Find(Of ComboBox)(Form, "cmbPortName").Items.Clear()
+        Click("btnConnect")
         Assert.Equal("COMM OFF", Text("lblConnect"))
     End Sub
 

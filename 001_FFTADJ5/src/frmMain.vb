@@ -193,6 +193,7 @@ Public Class frmMain
             ThStat = ThOrg
         Else
 
+            If cmbPortName.SelectedItem Is Nothing Then Exit Sub
             SerialPort1.PortName = cmbPortName.SelectedItem.ToString
             CommName = cmbPortName.SelectedItem.ToString
             SerialPort1.Close()

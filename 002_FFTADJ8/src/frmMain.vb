@@ -258,6 +258,7 @@ Public Class frmMain
             ' Reset to 5 so the first mode report of the next connection shows no message.
             ThStat = 5
         Else
+            If cmbPortName.SelectedItem Is Nothing Then Exit Sub
             SerialPort1.PortName = cmbPortName.SelectedItem.ToString()
             CommName = cmbPortName.SelectedItem.ToString()
 
