@@ -153,6 +153,15 @@ Public MustInherit Class Jobs
     End Sub
 
     <Fact>
+    Public Sub TextThatIsNoNumberIsIgnored()
+        Connect(Open(New Device()))
+        Click("btnManu")
+        Find(Of TextBox)(Form, "txtThrsh").Text = "abc"
+        Raise(Find(Of TextBox)(Form, "txtThrsh"), "OnKeyPress", New KeyPressEventArgs(vbCr))
+        Assert.Equal(Connected, Slider().Value)
+    End Sub
+
+    <Fact>
     Public Sub ChoosingAnOutput()
         Dim dev As Device = Open(New Device("1000:3000"))
         Connect(dev)
@@ -277,15 +286,6 @@ Public Class FFTADJ8 : Inherits Jobs
     Protected Overrides ReadOnly Property SliderMax As Integer = 70
     Protected Overrides ReadOnly Property Moved As Integer = 50
     Protected Overrides ReadOnly Property MovedFrame As String = "H0C5A"
-
-    <Fact>
-    Public Sub TextThatIsNoNumberIsIgnored()
-        Connect(Open(New Device()))
-        Click("btnManu")
-        Find(Of TextBox)(Form, "txtThrsh").Text = "abc"
-        Raise(Find(Of TextBox)(Form, "txtThrsh"), "OnKeyPress", New KeyPressEventArgs(vbCr))
-        Assert.Equal(40, Slider().Value)
-    End Sub
 
     <Fact>
     Public Sub AltShowsTheDeviceValue()

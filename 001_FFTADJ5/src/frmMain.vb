@@ -600,6 +600,7 @@ wait:
 
     Private Sub txtThrsh_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtThrsh.KeyPress
         If e.KeyChar = Chr(&HD) Then
+            If Not IsNumeric(txtThrsh.Text) Then Exit Sub
             ' Clamped before the slider takes it. The slider's ValueChanged then queues the send.
             Threshold = CInt(txtThrsh.Text)
             If Threshold > 11000 Then Threshold = 11000
