@@ -156,6 +156,7 @@ Public Class frmMain
             MsgBox(ex.Message)
             Ret = False
         End Try
+        Return Ret
     End Function
 
     ''' <summary>
