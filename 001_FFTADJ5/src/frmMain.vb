@@ -342,6 +342,8 @@ Public Class frmMain
         plnk = New Pen(Color.Green)
         plnk.DashStyle = System.Drawing.Drawing2D.DashStyle.Dash
         g.DrawLine(plnk, 2, Threshold, 945, Threshold)
+        plnk.Dispose()
+        g.Dispose()
         ' ValueChanged fires only when the value differs. When Mode is not 0 it sets ThreFlg, and
         ' Timer2 then sends this value back to the device.
         trkbThesh.Value = Threshold
@@ -362,6 +364,7 @@ Public Class frmMain
         GenX = 35
         GenY = PictureBoxF.Height - 25
         Dim Bmp As Bitmap = New Bitmap(PictureBoxF.Width, PictureBoxF.Height)
+        If PictureBoxF.Image IsNot Nothing Then PictureBoxF.Image.Dispose()
         PictureBoxF.Image = Bmp
         Dim g As Graphics = Graphics.FromImage(PictureBoxF.Image)
         g.Clear(Color.White)
@@ -381,6 +384,7 @@ Public Class frmMain
             g.DrawLine(Pens.Orange, 0, i * 1000, j, i * 1000)
         Next
         g.DrawLine(Pens.Blue, 0, 0, j, 0)
+        dashPen.Dispose()
         dashPen = New Pen(Color.Aquamarine)
         dashPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Dash
         j = 11000
@@ -399,6 +403,8 @@ Public Class frmMain
         Next
         g.DrawRectangle(Pens.Blue, 0, 10, 945, j)
         g.Dispose()
+        fnt.Dispose()
+        mybrush.Dispose()
         IndexF = 0
     End Sub
 
@@ -443,6 +449,7 @@ Public Class frmMain
                 End If
             Next
         End If
+        orgn.Dispose()
         g.Dispose()
         IndexF = 0
     End Sub

@@ -501,6 +501,8 @@ Public Class frmMain
         thrPen.DashStyle = Drawing2D.DashStyle.Dash
 
         DrawLineFreq(CG, thrPen, MIN_X, Threshold, MAX_X, Threshold)
+        thrPen.Dispose()
+        CG.Dispose()
 
         trkbThesh.Value = Threshold
         txtThrsh.Text = Threshold
@@ -572,6 +574,7 @@ Public Class frmMain
 
         ' ここで、Graphicオブジェクトを取得
         objBmp = New Bitmap(PictureBoxF.Width, PictureBoxF.Height)
+        If PictureBoxF.Image IsNot Nothing Then PictureBoxF.Image.Dispose()
         PictureBoxF.Image = objBmp
         objGra = Graphics.FromImage(PictureBoxF.Image)
 
@@ -612,6 +615,7 @@ Public Class frmMain
             DrawLineFreq(objGra, Pens.Orange, MIN_X, J, MAX_X, J)
         Next
 
+        dashPen.Dispose()
         dashPen = New Pen(Color.Aquamarine)
         ' pen の設定を行う
         dashPen.DashStyle = Drawing2D.DashStyle.Dash
@@ -627,6 +631,8 @@ Public Class frmMain
         DrawRectangleFreq(objGra, Pens.Blue, MIN_X, MIN_Y, MAX_X, MAX_Y)
 
         objGra.Dispose()
+        objFont.Dispose()
+        objBrsh.Dispose()
 
         IndexF = 0
 
@@ -686,6 +692,7 @@ Public Class frmMain
             Next
         End If
 
+        linePen.Dispose()
         CG.Dispose()
         ' With IndexF cleared, a redraw without fresh data shows only the frame and the threshold
         ' line.
