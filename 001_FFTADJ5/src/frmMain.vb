@@ -59,7 +59,7 @@ Public Class frmMain
                                             ComboBox5, ComboBox6, ComboBox7, ComboBox8, _
                                             ComboBox9, ComboBox10}
         For i = 0 To cmbboxOUTs.Length - 1
-            AddHandler cmbboxOUTs(i).SelectedIndexChanged, AddressOf cmbboxOUTs_TextChanged
+            AddHandler cmbboxOUTs(i).SelectedIndexChanged, AddressOf cmbboxOUTs_SelectedIndexChanged
             AddHandler cmbboxOUTs(i).DropDown, AddressOf cmbboxOUTs_DropDown
             AddHandler cmbboxOUTs(i).DropDownClosed, AddressOf cmbboxOUTs_DropDownClosed
         Next
@@ -617,7 +617,7 @@ wait:
         End If
     End Sub
 
-    Private Sub cmbboxOUTs_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmbboxOUTs_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
         If OpenF Then
             Dim i, j As Integer
             Dim n As Integer = CType(sender, ComboBox).Tag

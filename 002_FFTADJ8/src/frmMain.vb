@@ -74,7 +74,7 @@ Public Class frmMain
 
         ' Combobox 10個に Eventを設定
         For I = 0 To cmbboxOUTs.Length - 1
-            AddHandler cmbboxOUTs(I).SelectedIndexChanged, AddressOf cmbboxOUTs_TextChanged
+            AddHandler cmbboxOUTs(I).SelectedIndexChanged, AddressOf cmbboxOUTs_SelectedIndexChanged
             AddHandler cmbboxOUTs(I).DropDown, AddressOf cmbboxOUTs_DropDown
             AddHandler cmbboxOUTs(I).DropDownClosed, AddressOf cmbboxOUTs_DropDownClosed
         Next I
@@ -969,7 +969,7 @@ Public Class frmMain
     End Sub
 
 
-    Private Sub cmbboxOUTs_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cmbboxOUTs_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         '出力端子に割り当てる周波数が変更されたときの動作
 
         If OpenF Then
