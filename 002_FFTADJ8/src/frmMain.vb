@@ -41,7 +41,7 @@ Public Class frmMain
     Private Const NoSel As String = " ----"
     Private Const ThOrg = 5 ' Threshold 設定モードの初期状態(内部)
     Private ThrMess(2) As String
-    Private ThStat As Integer = 5   'Thresholdの状態  Null=5, Volumeモード = 1 その他 = 0
+    Private ThStat As Integer = ThOrg   'Thresholdの状態  Null=5, Volumeモード = 1 その他 = 0
     Private cmbboxOUTs() As ComboBox
 
     'グラフエリアのサイズ
@@ -255,8 +255,8 @@ Public Class frmMain
 
             lblThrMess.BackColor = Color.Silver
             lblThrMess.Text = ""
-            ' Reset to 5 so the first mode report of the next connection shows no message.
-            ThStat = 5
+            ' Reset to ThOrg so the first mode report of the next connection shows no message.
+            ThStat = ThOrg
         Else
             If cmbPortName.SelectedItem Is Nothing Then Exit Sub
             SerialPort1.PortName = cmbPortName.SelectedItem.ToString()
@@ -385,7 +385,7 @@ Public Class frmMain
 
     ''' <summary>
     ''' Called with the mode byte of every 325-byte reply, and acts only when that byte differs from
-    ''' ThStat. Any nonzero byte counts as volume mode. ThStat starts at 5, so the first report
+    ''' ThStat. Any nonzero byte counts as volume mode. ThStat starts at ThOrg, so the first report
     ''' after connecting always acts, and NmessF keeps that first change silent.
     ''' </summary>
     Private Sub ThrshAtribute(ByVal thrvol As Integer)
@@ -398,7 +398,7 @@ Public Class frmMain
         ' NmessF    モードの遷移が Null以外の状態から来たときの時　True をセット
         
         'nullから来た時は、トグルしない  
-        If ThStat = 5 Then
+        If ThStat = ThOrg Then
             NmessF = True
         End If
 
@@ -598,7 +598,7 @@ Public Class frmMain
         ' At the designer size of 502x220, W = 502-25-10 = 467, so BIX is about 0.074 px/Hz and
         ' 1000 Hz is about 74 px. H = 220-18-7 = 195, so BIY is about 2.17 px/dB and 20 dB is
         ' about 43 px. These match the label steps of 74 and 43 above.
-        H = PictureBoxF.Height - Yshft - 7    ' Yend
+        H = PictureBoxF.Height - Yshft - Yend
 
         BIX = W / MAX_X
         ' 90 is the span from MIN_Y (-20) to MAX_Y (70).
