@@ -125,7 +125,6 @@ Public Class frmMain
     ''' </summary>
     Private Function ReadData(ByVal rnum As Integer) As Boolean
         Dim Ret As Boolean = False
-        Dim n As Integer
         Dim ST, ET As Integer
 
         ST = GetTickCount()
@@ -135,7 +134,6 @@ Public Class frmMain
                 Ret = False
                 Exit Do
             End If
-            n = SerialPort1.BytesToRead()
             If SerialPort1.BytesToRead >= rnum Then
                 Ret = True
                 Exit Do
@@ -164,7 +162,7 @@ Public Class frmMain
     ''' data bits, no parity, 1 stop bit, and checks the device reply to "A".
     ''' </summary>
     Private Sub btnOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConnect.Click
-        Dim i, n, j As Integer
+        Dim i, j As Integer
         Dim ErrMess As String = ""
         If SerialPort1.IsOpen Then
             Timer1.Enabled = False
@@ -620,7 +618,6 @@ wait:
     Private Sub cmbboxOUTs_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
         If OpenF Then
             Dim i, j As Integer
-            Dim n As Integer = CType(sender, ComboBox).Tag
             Timer1.Enabled = False
             sDATA(0) = Asc("F")
             ' All ten outputs are sent, not just the changed one: 'F', ten 4-digit uppercase hex
@@ -662,7 +659,6 @@ wait:
 
 
     Private Sub btnWrite_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnWrite.Click
-        Dim n As Integer
         Dim str As String
         Dim ttl As String
         Dim Dgr As DialogResult

@@ -162,7 +162,6 @@ Public Class frmMain
         '通信で受信されているデータのうち必要なデータ分が得られるかチェック
 
         Dim lngTimeOut As Integer
-        Dim BytN As Integer
         ReadData = False
 
         'タイムアウトのカウント開始
@@ -176,8 +175,6 @@ Public Class frmMain
             End If
 
             ' 受信バッファにあるバイト数を取得
-            BytN = SerialPort1.BytesToRead
-
             If SerialPort1.BytesToRead >= rnum Then
                 'データが揃っていればTRUEを返す
                 ReadData = True
@@ -974,8 +971,6 @@ Public Class frmMain
 
         If OpenF Then
 
-            'どのCombobox が変えられたか把握するため着火した control の Tagを取得
-            Dim cmbLoc As Integer = CInt(DirectCast(sender, System.Windows.Forms.ComboBox).Tag)
             Dim sSTmp As String
             Dim J As Integer
             Dim K As Integer
