@@ -347,7 +347,7 @@ Public Class frmMain
         trkbThesh.Value = Threshold
         txtThrsh.Text = Threshold
         ' The readout is 20*log10(value/10): 1000 shows 40 and 11000 shows 61.
-        lblTest.Text = Format(CDbl(20 * Math.Log10(trkbThesh.Value / 10)), "##")
+        lblTest.Text = Format(20 * Math.Log10(trkbThesh.Value / 10), "##")
     End Sub
 
     ''' <summary>
@@ -572,7 +572,7 @@ wait:
         If Mode <> 0 Then
             ThreFlg = True
             txtThrsh.Text = trkbThesh.Value
-            lblTest.Text = Format(CDbl(20 * Math.Log10(trkbThesh.Value / 10)), "##")
+            lblTest.Text = Format(20 * Math.Log10(trkbThesh.Value / 10), "##")
         End If
     End Sub
 

@@ -287,8 +287,8 @@ Public Class frmMain
                 WaitH(150)
 
                 ' 送信バッファー内の文字を消去する
-                sDATA(0) = &H41S ' A
-                sDATA(1) = &HDS
+                sDATA(0) = &H41 ' A
+                sDATA(1) = &HD
                 ' 'A' is sent twice. The reply to the first, along with anything left from the
                 ' reset, is discarded, so the 24-byte reply to the second starts at rDATA(0).
                 bRet = SendData(sDATA, 2)
@@ -456,8 +456,8 @@ Public Class frmMain
                     'モードを内部に変えた際は現状の設定を反映させるために コマンド'S'で
                     '内部設定値をデバイスへ新規に送信する必要がある。
                     '前モードが不定であった場合でも、送信を行う
-                    sDATA(0) = &H53S ' S
-                    sDATA(1) = &HDS
+                    sDATA(0) = &H53 ' S
+                    sDATA(1) = &HD
                     bRet = SendData(sDATA, 2)
 
                     bRet = ReadData(1)
@@ -720,8 +720,8 @@ Public Class frmMain
         Application.DoEvents()
 
         ' 転送要求を送信
-        sDATA(0) = &H47S ' G
-        sDATA(1) = &HDS
+        sDATA(0) = &H47 ' G
+        sDATA(1) = &HD
         bRet = SendData(sDATA, 2)
 
         Application.DoEvents()
@@ -791,8 +791,8 @@ Public Class frmMain
 
             Application.DoEvents()
             ' 転送要求を送信
-            sDATA(0) = &H47S ' G
-            sDATA(1) = &HDS
+            sDATA(0) = &H47 ' G
+            sDATA(1) = &HD
             bRet = SendData(sDATA, 2)
 
             Application.DoEvents()
@@ -806,7 +806,7 @@ Public Class frmMain
         Dim I As Integer
         Dim K As Integer
 
-        bRet = ReadData(&H145S) ' 325 byte
+        bRet = ReadData(&H145) ' 325 byte
         If bRet Then
             ' AD の FIFO 受信データと FFT 解析結果の受信データを分離する処理
             ' AD の FIFO データの並び 各2バイト×64個            ベースアドレス + 000 AD0-H
@@ -832,7 +832,7 @@ Public Class frmMain
             '                                                     + 195 InputVol-L
 
             'ADデータの整理
-            For I = 0 To &H7FS
+            For I = 0 To &H7F
                 'ADデータ
                 adinDATA(I) = rDATA(I)
                 IndexA += 1
@@ -843,7 +843,7 @@ Public Class frmMain
             ' high byte, its low byte, then the on/off flag for that bin. K therefore ends at 320,
             ' where the threshold pair, the mode byte and the volume pair follow, 325 bytes in
             ' all.
-            For I = 0 To &HBFS Step 3
+            For I = 0 To &HBF Step 3
                 ' FFTの結果を 2byte*64(実データは63)で取得
                 ' MSB で  Input = (結果MSB*256 + 結果LSB)をDataに
                 ' Input を結果 着信順に入れた配列を作る。
@@ -921,7 +921,7 @@ Public Class frmMain
             ThesTmp = 10 ^ (Threshold / 20) * 10
 
             'デバイスへ書き込み
-            sDATA(0) = &H48S ' H
+            sDATA(0) = &H48 ' H
             ' Sends the value as four ASCII hex digits, padded by prefixing "000" and keeping the
             ' right four characters: 1000 becomes "3E8", then "03E8". The frame is 'H', four
             ' digits, CR.
@@ -931,7 +931,7 @@ Public Class frmMain
             For i = 1 To 4
                 sDATA(i) = Asc(Mid(sTmp, i, 1))
             Next
-            sDATA(5) = &HDS
+            sDATA(5) = &HD
             bRet = SendData(sDATA, 6)
 
             If Mode = 0 Then
@@ -979,7 +979,7 @@ Public Class frmMain
 
             ' Every change sends all ten assignments in one 'F' frame, not only the box that
             ' changed.
-            sDATA(0) = &H46S ' F
+            sDATA(0) = &H46 ' F
             For J = 0 To 9
                 Dim idxTmp As Integer = cmbboxOUTs(J).SelectedIndex + 1
                 '選択番号を Hexに変換したものを sDATAに書き込む
@@ -1068,8 +1068,8 @@ Public Class frmMain
                 Timer1.Enabled = False
 
                 ' 転送要求を送信
-                sDATA(0) = &H50S ' P
-                sDATA(1) = &HDS
+                sDATA(0) = &H50 ' P
+                sDATA(1) = &HD
                 bRet = SendData(sDATA, 2)
 
                 'データを読み込む
@@ -1078,7 +1078,7 @@ Public Class frmMain
                 If bRet Then
                     ' 'O' (&H4F) in the first of the three awaited bytes means the write
                     ' succeeded.
-                    If rDATA(0) = &H4FS Then
+                    If rDATA(0) = &H4F Then
                         strMess = "デバイスの不揮発メモリに Threshold値と" & vbCr _
                                   & "出力端子に対応する周波数を書込みました。"
                         titleBar = "Command done"
