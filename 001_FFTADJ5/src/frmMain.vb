@@ -332,15 +332,15 @@ Public Class frmMain
 
     Private Sub DispThreshold()
         Dim g As Graphics = PictureBoxF.CreateGraphics()
-        Dim plnk As Pen
+        Dim thrPen As Pen
 
         PictureBoxF.Refresh()
         g.TranslateTransform(GenX, GenY)
         Call g.ScaleTransform(reduceX, -reduceY)
-        plnk = New Pen(Color.Green)
-        plnk.DashStyle = System.Drawing.Drawing2D.DashStyle.Dash
-        g.DrawLine(plnk, 2, Threshold, 945, Threshold)
-        plnk.Dispose()
+        thrPen = New Pen(Color.Green)
+        thrPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Dash
+        g.DrawLine(thrPen, 2, Threshold, 945, Threshold)
+        thrPen.Dispose()
         g.Dispose()
         ' ValueChanged fires only when the value differs. When Mode is not 0 it sets ThreFlg, and
         ' Timer2 then sends this value back to the device.

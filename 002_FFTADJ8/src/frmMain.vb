@@ -639,7 +639,7 @@ Public Class frmMain
         'グラフを表示
         Dim CG As Graphics
         Dim linePen As Pen
-        Dim Dflt As Integer
+        Dim J As Integer
 
         CG = PictureBoxF.CreateGraphics
         CG.TranslateTransform(0, PictureBoxF.Height - 1)
@@ -680,11 +680,11 @@ Public Class frmMain
             ' A box showing k*100 Hz has SelectedIndex k-1 and so reads OnOfFlg(k), the same bin
             ' drawn at k*100 Hz. Colouring is skipped while a list is open, so the white set in
             ' DropDown stays.
-            For Dflt = 0 To 9
-                If OnOfFlg(cmbboxOUTs(Dflt).SelectedIndex + 1) Then
-                    cmbboxOUTs(Dflt).BackColor = Color.Coral
+            For J = 0 To 9
+                If OnOfFlg(cmbboxOUTs(J).SelectedIndex + 1) Then
+                    cmbboxOUTs(J).BackColor = Color.Coral
                 Else
-                    cmbboxOUTs(Dflt).BackColor = Color.White
+                    cmbboxOUTs(J).BackColor = Color.White
                 End If
             Next
         End If
