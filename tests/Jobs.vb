@@ -252,10 +252,15 @@ Public MustInherit Class Jobs
         Using p As Process = Process.Start(New ProcessStartInfo("mono", exe) With {.UseShellExecute = False})
             Try
                 Dim xdo As Func(Of String, String) = Function(args) Process.Start(New ProcessStartInfo("timeout", "20 xdotool " & args) With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd().Trim()
-                Dim w As String = xdo("search --sync --name ""^Setter for Audio FRQ Sensor$""")
-                Threading.Thread.Sleep(1000)
-                xdo("mousemove --window " & w & " " & x & " " & y & " click 1")
-                Assert.True(p.WaitForExit(10000))
+                ' A search can die on a window that closes meanwhile, or find more than one: click each found, until the program ends.
+                For tries As Integer = 1 To 5
+                    For Each w As String In xdo("search --sync --name ""^Setter for Audio FRQ Sensor$""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+                        Threading.Thread.Sleep(1000)
+                        xdo("mousemove --window " & w & " " & x & " " & y & " click 1")
+                    Next
+                    If p.WaitForExit(4000) Then Exit For
+                Next
+                Assert.True(p.HasExited)
                 Assert.Equal(0, p.ExitCode)
             Finally
                 If Not p.HasExited Then p.Kill()
