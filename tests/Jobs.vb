@@ -243,7 +243,7 @@ Public MustInherit Class Jobs
     ' End ends the whole process, so the program runs as its own process and its real window is clicked.
     <Fact>
     Public Sub EndExits()
-        Dim dev As Device = Open(New Device())
+        Open()
         Dim btnEnd As Button = Find(Of Button)(Form, "btnEnd")
         Dim x As Integer = btnEnd.Left + btnEnd.Width \ 2, y As Integer = btnEnd.Top + btnEnd.Height \ 2
         Dim exe As String = Form.GetType().Assembly.Location
